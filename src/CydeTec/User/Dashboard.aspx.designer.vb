@@ -1,4 +1,4 @@
-Partial Class CydeTec_User_Dashboard
+Partial Public Class CydeTec_User_Dashboard
 
     Protected WithEvents btnUserSettings As Global.System.Web.UI.WebControls.LinkButton
 
