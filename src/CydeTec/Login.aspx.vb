@@ -7,10 +7,10 @@ Public Class CydeTec_Login
     Protected WithEvents btnLogin As Button
 
     Protected Sub btnLogin_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnLogin.Click
-        ' Mono's RedirectFromLoginPage goes to index.aspx, not to the defaultUrl of web.config, when there is no ReturnUrl
+        ' Mono's RedirectFromLoginPage goes to index.aspx, not to web.config's defaultUrl
         If IsValid Then
             FormsAuthentication.SetAuthCookie(txtLoginName.Text, False)
-            Response.Redirect(If(Request.QueryString("ReturnUrl"), FormsAuthentication.DefaultUrl))
+            Response.Redirect(FormsAuthentication.DefaultUrl)
         End If
     End Sub
 

@@ -27,8 +27,6 @@ Public Class GenericPopup
         pnlPopup.CssClass = "popup " & icon.ToString & " " & width.ToString
         lblTitle.Text = HttpUtility.HtmlEncode(title)
         lblMessage.Text = message
-        btnYes.Visible = buttons = PopUpButton.YesNo
-        btnNo.Visible = buttons = PopUpButton.YesNo
         ViewState("CommandName") = commandName
         ViewState("CommandArgument") = commandArgument
         pnlPopup.Visible = True
