@@ -8,9 +8,9 @@
     <asp:ScriptManager ID="ScriptManager1" runat="server" />
     <asp:LinkButton ID="btnUserSettings" runat="server" Text="User Settings" />
     <p><asp:Label ID="lblUserInfo" runat="server" /></p>
-    <asp:ImageButton ID="btnSubmitNew" runat="server" ImageUrl="~/images/blank.gif" AlternateText="Submit New" />
-    <asp:ImageButton ID="btnContactUs" runat="server" ImageUrl="~/images/blank.gif" AlternateText="Contact Us" />
-    <asp:ImageButton ID="btnFindADealer" runat="server" ImageUrl="~/images/blank.gif" AlternateText="Find a Dealer" />
+    <asp:ImageButton ID="btnSubmitNew" runat="server" ImageUrl="~/images/button.png" AlternateText="Submit New" />
+    <asp:ImageButton ID="btnContactUs" runat="server" ImageUrl="~/images/button.png" AlternateText="Contact Us" />
+    <asp:ImageButton ID="btnFindADealer" runat="server" ImageUrl="~/images/button.png" AlternateText="Find a Dealer" />
     <asp:UpdatePanel ID="UpdatePanel1" runat="server">
         <ContentTemplate>
             <asp:GridView ID="gvDashboard" runat="server" AutoGenerateColumns="false" DataKeyNames="ClientID" AllowPaging="true" PageSize="5">
@@ -20,8 +20,8 @@
                     <asp:TemplateField HeaderText="Submission Date"><ItemTemplate><asp:Label ID="lblSubmissionDate" runat="server" /></ItemTemplate></asp:TemplateField>
                     <asp:TemplateField>
                         <ItemTemplate>
-                            <asp:ImageButton ID="btnEdit" runat="server" CommandName="EditRedemption" ImageUrl="~/images/blank.gif" AlternateText="Edit" />
-                            <asp:ImageButton ID="btnDelete" runat="server" CommandName="DeleteRedemption" ImageUrl="~/images/blank.gif" AlternateText="Delete" />
+                            <asp:ImageButton ID="btnEdit" runat="server" CommandName="EditRedemption" ImageUrl="~/images/button.png" AlternateText="Edit" />
+                            <asp:ImageButton ID="btnDelete" runat="server" CommandName="DeleteRedemption" ImageUrl="~/images/button.png" AlternateText="Delete" />
                             <asp:LinkButton ID="btnViewReceipt" runat="server" CommandName="ViewReceipt" Text="View Receipt" />
                         </ItemTemplate>
                     </asp:TemplateField>
