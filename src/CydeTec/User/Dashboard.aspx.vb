@@ -183,13 +183,13 @@ Partial Class CydeTec_User_Dashboard
             If item.PurchaseDate = CDate("01/01/1900") Then
                 lblPurchaseDate.Text = String.Empty
             Else
-                lblPurchaseDate.Text = FormatDateTime(item.PurchaseDate, 2)
+                lblPurchaseDate.Text = FormatDateTime(item.PurchaseDate, DateFormat.ShortDate)
             End If
 
             If item.SubmissionDate = CDate("01/01/1900") Then
                 lblSubmissionDate.Text = String.Empty
             Else
-                lblSubmissionDate.Text = FormatDateTime(item.SubmissionDate, 2)
+                lblSubmissionDate.Text = FormatDateTime(item.SubmissionDate, DateFormat.ShortDate)
             End If
 
             If item.Indicator = 0 Then
